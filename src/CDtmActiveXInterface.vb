@@ -101,8 +101,8 @@ Public Class CDtmActiveXInterface
 		Return True
 	End Function
 
-	Public Sub AllowFinalPrepareToRelease()
-		Me.m_FinalPrepareToReleaseAllowed = True
+	Public Sub AllowFinalPrepareToRelease(Optional ByVal aAllow As Boolean = True)
+		Me.m_FinalPrepareToReleaseAllowed = aAllow
 	End Sub
 
 	Public ReadOnly Property FinalPrepareToReleaseAllowed() As Boolean

@@ -879,7 +879,7 @@ Public Class CDtmGui
 			'Disallow the final prepare on closing - until FDT allows it explicitly
 			Dim actx As CDtmActiveXInterface = Me.m_GuiControlState.ActiveXInterface
 			If (actx IsNot Nothing) Then
-				actx.AllowFinalPrepareToRelease()
+				actx.AllowFinalPrepareToRelease(False)
 			End If
 
 			Me.DtmGUIEvent(IGUIObserver.GuiManEventType.GuiExit, Me.m_GuiControlState.GuiControl.InvokeId)

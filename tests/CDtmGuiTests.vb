@@ -35,8 +35,9 @@ Public Class CDtmGuiTests
 		Using host As New CTestHost
 			host.DataServer.IsRemote = aIsRemote
 			host.Init()
+			host.Send(GuiManEventType.AllowFinalPrepareToRelease)
 			Assert.True(host.Gui.ExitGUI())
-			Assert.Equal(aIsRemote, host.ActiveX.FinalPrepareToReleaseAllowed)
+			Assert.Equal(Not aIsRemote, host.ActiveX.FinalPrepareToReleaseAllowed)
 			host.Send(GuiManEventType.Language, 1031)
 			Assert.Equal("", host.Shown("Language"))
 		End Using

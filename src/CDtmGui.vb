@@ -549,17 +549,17 @@ Public Class CDtmGui
 			Case GuiManEventType.StartReadNodeParameter
 
 			Case GuiManEventType.DoneReadNodeParameter
-				Dim cyclicRefreshID As String = String.Empty
+				Dim invokeId As String = String.Empty
 				Dim success As Boolean = False
-				If GetDoneParameters(aEventParameter, cyclicRefreshID, success) Then
+				If GetDoneParameters(aEventParameter, invokeId, success) Then
 					' Bestätigung eines Lesezugriffes abgeschlossen - Daten liegen vor
 
 					' MalFDT5_Device:
 					' Probleme mit dem Prüfen des Parametersetnamens. Alle Parameter
 					' werden als Device angesehen, deshalb braucht der Test und das 
 					' Parameterset hier nicht mehr übergeben werden
-					If cyclicRefreshID.StartsWith(guiControl.InvokeId) Then
-						If Not actx.SetGUIDoneReadNodeParameter(cyclicRefreshID, success) Then
+					If invokeId.StartsWith(guiControl.InvokeId) Then
+						If Not actx.SetGUIDoneReadNodeParameter(invokeId, success) Then
 							Me.m_Tracer.ReportMessage("CDtmGui.DtmGUISyncEvent; Case IGUIObserver.GuiManEventType.DoneReadNodeParameter: SetGUIDoneReadNodeParameter returned False ", ITracer.RTSeverity.TraceError)
 						End If
 					End If
@@ -568,17 +568,17 @@ Public Class CDtmGui
 			Case GuiManEventType.StartWriteNodeParameter
 
 			Case GuiManEventType.DoneWriteNodeParameter
-				Dim cyclicRefreshID As String = String.Empty
+				Dim invokeId As String = String.Empty
 				Dim success As Boolean = False
-				If GetDoneParameters(aEventParameter, cyclicRefreshID, success) Then
+				If GetDoneParameters(aEventParameter, invokeId, success) Then
 					' Bestätigung eines Lesezugriffes abgeschlossen - Daten liegen vor
 
 					' MalFDT5_Device:
 					' Probleme mit dem Prüfen des Parametersetnamens. Alle Parameter
 					' werden als Device angesehen, deshalb braucht der Test und das 
 					' Parameterset hier nicht mehr übergeben werden
-					If cyclicRefreshID.StartsWith(guiControl.InvokeId) Then
-						If Not actx.SetGUIDoneWriteNodeParameter(cyclicRefreshID, success) Then
+					If invokeId.StartsWith(guiControl.InvokeId) Then
+						If Not actx.SetGUIDoneWriteNodeParameter(invokeId, success) Then
 							Me.m_Tracer.ReportMessage("CDtmGui.DtmGUISyncEvent; Case IGUIObserver.GuiManEventType.DoneWriteNodeParameter: SetGUIDoneWriteNodeParameter returned False ", ITracer.RTSeverity.TraceError)
 						End If
 					End If
@@ -588,12 +588,12 @@ Public Class CDtmGui
 				actx.SetGUIDoWriteParameter()
 
 			Case GuiManEventType.DoneWriteParameter
-				Dim cyclicRefreshID As String = String.Empty
+				Dim invokeId As String = String.Empty
 				Dim success As Boolean = False
-				If GetDoneParameters(aEventParameter, cyclicRefreshID, success) Then
-					' cyclicRefreshID bezieht sich auf aufProzessAbbruch
-					If (cyclicRefreshID.StartsWith(guiControl.InvokeId)) Then
-						If (Not actx.SetGUIDoneWriteParameter(cyclicRefreshID, success)) Then
+				If GetDoneParameters(aEventParameter, invokeId, success) Then
+					' invokeId bezieht sich auf aufProzessAbbruch
+					If (invokeId.StartsWith(guiControl.InvokeId)) Then
+						If (Not actx.SetGUIDoneWriteParameter(invokeId, success)) Then
 							Me.m_Tracer.ReportMessage("CDtmGui.DtmGUISyncEvent; Case IGUIObserver.GuiManEventType.DoneWriteParameter: SetGUIDoneWriteParameter returned False ", ITracer.RTSeverity.TraceError)
 						End If
 					Else

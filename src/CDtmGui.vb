@@ -381,10 +381,10 @@ Public Class CDtmGui
 		Try
 			' Any cast or index failure returns False. The ByRef outputs may then be partly
 			' assigned.
-			Dim events() As Object = CType(aEventParameter, Object())
-			aCyclicRefreshId = CStr(events(0))
-			aSuccess = CBool(events(1))
-			aCyclicRefreshContinued = CBool(events(2))
+			Dim parameters() As Object = CType(aEventParameter, Object())
+			aCyclicRefreshId = CStr(parameters(0))
+			aSuccess = CBool(parameters(1))
+			aCyclicRefreshContinued = CBool(parameters(2))
 			Return True
 		Catch e As System.Exception
 			Return False
@@ -394,9 +394,9 @@ Public Class CDtmGui
 	' Ermittlung der Parameter der Done-Events
 	Private Shared Function GetDoneParameters(ByVal aEventParameter As Object, ByRef aInvokeId As String, ByRef aSuccess As Boolean) As Boolean
 		Try
-			Dim events() As Object = CType(aEventParameter, Object())
-			aInvokeId = CStr(events(0))
-			aSuccess = CBool(events(1))
+			Dim parameters() As Object = CType(aEventParameter, Object())
+			aInvokeId = CStr(parameters(0))
+			aSuccess = CBool(parameters(1))
 			Return True
 		Catch e As System.Exception
 			Return False
@@ -407,11 +407,11 @@ Public Class CDtmGui
 	' Ermittlung der Parameter des ProcessProgressEvents auf Fehler
 	Private Shared Function GetProcessProgressParameters(ByVal aEventParameter As Object, ByRef aInvokeId As String, ByRef aProcent As Short, ByRef aIsCyclic As Boolean, ByRef aIsPrivateFunc As Boolean) As Boolean
 		Try
-			Dim events() As Object = CType(aEventParameter, Object())
-			aInvokeId = CStr(events(0))
-			aProcent = CShort(events(1))
-			aIsCyclic = CBool(events(2))
-			aIsPrivateFunc = CBool(events(3))
+			Dim parameters() As Object = CType(aEventParameter, Object())
+			aInvokeId = CStr(parameters(0))
+			aProcent = CShort(parameters(1))
+			aIsCyclic = CBool(parameters(2))
+			aIsPrivateFunc = CBool(parameters(3))
 			Return True
 		Catch e As System.Exception
 			Return False

@@ -701,7 +701,7 @@ Public Class CDtmGui
 				If (TypeOf aEventParameter Is String) Then
 					Dim parameter As String = CStr(aEventParameter)
 					' FunctionId:NodeId
-					Dim functionNodeId() As String = parameter.Split(CChar(":"))
+					Dim functionNodeId() As String = parameter.Split(":"c)
 					If (functionNodeId.Length >= 2) Then
 						If (guiControl.FunctionId = functionNodeId(0)) Then
 							If (functionNodeId(1) <> "") Then
